@@ -1,0 +1,13 @@
+Imports System.Windows.Forms
+
+Public Class ButtonEx
+    Inherits Button
+
+    ''' <summary>
+    ''' The hint is set before the base paint, which draws the text.
+    ''' </summary>
+    Protected Overrides Sub OnPaint(e As PaintEventArgs)
+        e.Graphics.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias
+        MyBase.OnPaint(e)
+    End Sub
+End Class
