@@ -155,7 +155,7 @@ Public Class CheckFileVersionForm
         files.AddRange(Directory.GetFiles(path, searchPattern, SearchOption.TopDirectoryOnly))
 
         ' パス直下のフォルダを取得し、再帰呼び出しを行い追加する
-        For Each dir In Directory.GetDirectories(path, "*", SearchOption.TopDirectoryOnly)
+        For Each dir As String In Directory.GetDirectories(path, "*", SearchOption.TopDirectoryOnly)
             ' An error in one subfolder, such as denied access, skips only that subtree. Errors on
             ' the starting folder itself are not caught here.
             Try

@@ -5,13 +5,14 @@ Module MTimeCheck
     'Mtime関数呼び出し
     'Integer SwRegularLicenseCheck(TCHAR* sProgramID); http://www.mtime.co.jp/swkit/docs/sdk.html#M2   web.2301
 
-    Private Declare Function sShowCountDownDialog Lib "btm64si.dll" Alias "sShowCountDownDialog" (ByVal szProgramID As String, ByVal sMode As String) As Boolean
+    Friend Declare Function sShowCountDownDialog Lib "btm64si.dll" Alias "sShowCountDownDialog" (ByVal szProgramID As String, ByVal sMode As String) As Boolean
     ''' <summary>
     ''' Declared without Auto, so strings go out as ANSI. The Boolean result is read as a 4-byte
     ''' BOOL.
     ''' </summary>
     Private Declare Function swRegularLicenseCheck2 Lib "btm64si.dll" Alias "swRegularLicenseCheck2" (ByVal szProgramID As String) As Boolean
     Private Declare Function sEnviromentInitialize Lib "btm64si.dll" Alias "sEnviromentInitialize" (ByVal szProgramID As String, ByVal szTrialOnly As String, ByVal szTarget As String, ByVal szUseDay As String) As Boolean
+    Friend Declare Function sReturnLicense Lib "btm64si.dll" Alias "sReturnLicense" (ByVal szProgramID As String) As Boolean
 
     ''' <summary>
     ''' Also forms the registry paths under Software\CKIT and Software\BTINFOX. Changing it orphans
