@@ -207,9 +207,9 @@ Public Class CheckFileVersionForm
             Dim fRoot = lstFileVerHistory.Items(i).SubItems(1).Text
 
             If fName IsNot Nothing AndAlso fRoot IsNot Nothing Then
-                ' Rebuilds the full path from the name and folder columns so it can be compared
-                ' with paths from the dialogs and folder scans.
-                Dim filePath As String = fRoot & "\" & fName
+                ' Rebuilds the full path from the name and folder columns with Path.Combine, so it
+                ' equals the paths from the dialogs, folder scans and drops, also in a root folder.
+                Dim filePath As String = Path.Combine(fRoot, fName)
                 alFilePath.Add(filePath)
             End If
         Next

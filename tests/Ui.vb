@@ -33,12 +33,12 @@ Module Ui
 
     Private Sub Answer(dialog As Form, path As String)
         Dim controls = All(dialog)
-        Dim tree = controls.FirstOrDefault(Function(c) c.GetType().Name = "FolderBrowserTreeView")
-        If tree IsNot Nothing Then
-            tree.GetType().GetProperty("SelectedPath").SetValue(tree, path)
+        Dim owner = dialog.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog)
+        If TypeOf owner Is FolderBrowserDialog Then
+            CType(owner, FolderBrowserDialog).SelectedPath = path
         Else
-            Dim label = controls.FindIndex(Function(c) c.Text = "File name:")
-            controls.Skip(label).OfType(Of ComboBox).First().Text = path
+            Dim label = controls.First(Function(c) c.Text = "File name:")
+            controls.OfType(Of ComboBox).OrderBy(Function(c) Math.Abs(c.Top - label.Top)).First().Text = path
         End If
         controls.OfType(Of Button).First(Function(b) {"OK", "Open", "Save"}.Contains(b.Text)).PerformClick()
     End Sub
