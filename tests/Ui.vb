@@ -5,7 +5,7 @@ Imports System.Reflection
 ''' <summary>
 ''' Answers the modal dialogs that a step opens, as a user would: each message box is read and closed,
 ''' a file dialog gets the path typed into "File name:", the folder dialog gets it as its SelectedPath
-''' (Mono's folder tree cannot be steered to a path outside the home folder), then OK.
+''' (Mono's folder tree did not select a path set on it here), then OK.
 ''' </summary>
 Module Ui
     Function Run(action As Action, Optional path As String = Nothing) As List(Of String)
