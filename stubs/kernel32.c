@@ -55,34 +55,30 @@ int GetPrivateProfileString(const char *app, const char *key, const char *def, c
 }
 
 int WritePrivateProfileString(const char *app, const char *key, const char *value, const char *file) {
-    char path[4096], line[4096], copy[4096];
+    char path[4096], line[4096], copy[4096], *text = NULL;
+    size_t length = 0;
     int inSection = 0, written = 0;
     unixPath(file, path, sizeof path);
     FILE *in = fopen(path, "r");
-    size_t cap = 4096, len = 0;
-    char *out = malloc(cap);
-    out[0] = '\0';
+    FILE *out = open_memstream(&text, &length);
     while (in && fgets(line, sizeof line, in)) {
-        size_t need = len + strlen(line) + strlen(app) + strlen(key) + strlen(value) + 8;
-        if (need > cap) out = realloc(out, cap = need * 2);
         strcpy(copy, line);
         int wasIn = inSection;
         if (isSection(copy, app, &inSection)) {
-            if (wasIn && !written) len += sprintf(out + len, "%s=%s\n", key, value), written = 1;
+            if (wasIn && !written) written = fprintf(out, "%s=%s\n", key, value);
         } else if (inSection && !written && keyValue(copy, key)) {
-            len += sprintf(out + len, "%s=%s\n", key, value), written = 1;
+            written = fprintf(out, "%s=%s\n", key, value);
             continue;
         }
-        len += sprintf(out + len, strchr(line, '\n') ? "%s" : "%s\n", line);
+        fprintf(out, strchr(line, '\n') ? "%s" : "%s\n", line);
     }
     if (in) fclose(in);
-    if (!written) {
-        out = realloc(out, len + strlen(app) + strlen(key) + strlen(value) + 8);
-        len += inSection ? sprintf(out + len, "%s=%s\n", key, value) : sprintf(out + len, "[%s]\n%s=%s\n", app, key, value);
-    }
+    if (!written && inSection) fprintf(out, "%s=%s\n", key, value);
+    else if (!written) fprintf(out, "[%s]\n%s=%s\n", app, key, value);
+    fclose(out);
     FILE *f = fopen(path, "w");
-    int ok = f && fputs(out, f) >= 0;
+    int ok = f && fputs(text, f) >= 0;
     if (f) ok = fclose(f) == 0 && ok;
-    free(out);
+    free(text);
     return ok;
 }
