@@ -90,21 +90,13 @@ Public Class AddinTests
         Assert.Null(Registry.CurrentUser.OpenSubKey(BtinfoxKey))
     End Sub
 
-    <Fact>
-    Public Sub MenuToolIsRefusedWithoutALicence()
-        Dim messages = Ui.Run(Sub() Call New SwAddin().ZenleTix())
-        Assert.Equal("ＣＡＤ便利ツール: ライセンスの取得ができないため実行できません。", Assert.Single(messages))
-    End Sub
-
-    <Fact>
-    Public Sub RemainingDaysAreRefusedWithoutALicence()
-        Dim messages = Ui.Run(Sub() Call New SwAddin().PririmexLkcheck())
-        Assert.Equal("ＣＡＤ便利ツール: ライセンスの残日数を表示できません。", Assert.Single(messages))
-    End Sub
-
-    <Fact>
-    Public Sub LicenceReturnIsRefused()
-        Dim messages = Ui.Run(Sub() Call New SwAddin().PririmexLHenkyaku())
-        Assert.Equal("ＣＡＤ便利ツール: ライセンスの返却ができませんでした。", Assert.Single(messages))
+    ''' <summary>The menu callbacks, called by name as SOLIDWORKS calls them.</summary>
+    <Theory>
+    <InlineData("ZenleTix", "ライセンスの取得ができないため実行できません。")>
+    <InlineData("PririmexLkcheck", "ライセンスの残日数を表示できません。")>
+    <InlineData("PririmexLHenkyaku", "ライセンスの返却ができませんでした。")>
+    Public Sub MenuCallbackIsRefusedWithoutALicence(callback As String, message As String)
+        Dim messages = Ui.Run(Sub() CallByName(New SwAddin(), callback, CallType.Method))
+        Assert.Equal("ＣＡＤ便利ツール: " & message, Assert.Single(messages))
     End Sub
 End Class
