@@ -105,7 +105,7 @@ Public Class CheckFileVersionForm
 
         If allFiles.Count = 0 Then
             MessageBox.Show("対象ファイルが見つかりません", DlgTitle)
-            btnCreateCSVFile.Enabled = False
+            btnCreateCSVFile.Enabled = (lstFileVerHistory.Items.Count <> 0)
             Exit Sub
         End If
 
@@ -448,10 +448,9 @@ Public Class CheckFileVersionForm
         Dim allFiles As String() =
                 DirectCast(e.Data.GetData(DataFormats.FileDrop, False), String())
         Dim idx As Integer
-        ' idx is still 0 here, so the first dropped item alone decides whether the drop is handled
-        ' as files or as a folder. In the folder branch, only that first item is scanned.
-        If File.Exists(allFiles(idx)) Then
-            For idx = 0 To allFiles.Length - 1
+        ' Each dropped item is handled in turn, as a file or as a folder.
+        For idx = 0 To allFiles.Length - 1
+            If File.Exists(allFiles(idx)) Then
                 ' Only all-lowercase or all-uppercase extensions match; a mixed-case extension
                 ' such as ".SldPrt" is not added.
                 Dim extName = Path.GetExtension(allFiles(idx))
@@ -462,59 +461,59 @@ Public Class CheckFileVersionForm
                         lstFileVerHistory.Items.Add(AddFileData(allFiles(idx)))
                     End If
                 End If
-            Next
-            If lstFileVerHistory.Items.Count <> 0 Then
-                btnCreateCSVFile.Enabled = True
-            End If
-        ElseIf Directory.Exists(allFiles(idx)) Then
-            'フォルダ配下のファイルを取得
-            Dim slddrwFiles As String()
-            Dim sldasmFiles As String()
-            Dim sldprtFiles As String()
-
-            Dim allDropFiles = New List(Of String)
-
-            '接頭辞が「~$」のものは除外
-            Dim filePath As String()
-            sldprtFiles = GetFiles(allFiles(idx), "*.sldprt", chkIncludeSubFolder.Checked)
-            filePath = sldprtFiles.Where(Function(s) Microsoft.VisualBasic.Left(Path.GetFileName(s), 2) <> "~$").ToArray
-            If filePath IsNot Nothing AndAlso filePath.Length > 0 Then allDropFiles.AddRange(filePath)
-            sldasmFiles = GetFiles(allFiles(idx), "*.sldasm", chkIncludeSubFolder.Checked)
-            filePath = sldasmFiles.Where(Function(s) Microsoft.VisualBasic.Left(Path.GetFileName(s), 2) <> "~$").ToArray
-            If filePath IsNot Nothing AndAlso filePath.Length > 0 Then allDropFiles.AddRange(filePath)
-            slddrwFiles = GetFiles(allFiles(idx), "*.slddrw", chkIncludeSubFolder.Checked)
-            filePath = slddrwFiles.Where(Function(s) Microsoft.VisualBasic.Left(Path.GetFileName(s), 2) <> "~$").ToArray
-            If filePath IsNot Nothing AndAlso filePath.Length > 0 Then allDropFiles.AddRange(filePath)
-
-            If allDropFiles.Count = 0 Then
-                MessageBox.Show("対象ファイルが見つかりません", DlgTitle)
-                btnCreateCSVFile.Enabled = False
-                Exit Sub
-            End If
-
-            '登録済みファイルの重複除外
-            Dim alFilePath As HashSet(Of String)
-            alFilePath = GetAlFilePath()
-
-            Dim addFiles As List(Of ListViewItem)
-            addFiles = New List(Of ListViewItem)
-
-            For Each inFile In allDropFiles
-                If alFilePath.Contains(inFile) = False Then
-                    addFiles.Add(AddFileData(inFile))
+                If lstFileVerHistory.Items.Count <> 0 Then
+                    btnCreateCSVFile.Enabled = True
                 End If
-            Next
+            ElseIf Directory.Exists(allFiles(idx)) Then
+                'フォルダ配下のファイルを取得
+                Dim slddrwFiles As String()
+                Dim sldasmFiles As String()
+                Dim sldprtFiles As String()
 
-            ' 一括追加を行う
-            If addFiles.Count > 0 Then
-                lstFileVerHistory.Items.AddRange(addFiles.ToArray)
+                Dim allDropFiles = New List(Of String)
+
+                '接頭辞が「~$」のものは除外
+                Dim filePath As String()
+                sldprtFiles = GetFiles(allFiles(idx), "*.sldprt", chkIncludeSubFolder.Checked)
+                filePath = sldprtFiles.Where(Function(s) Microsoft.VisualBasic.Left(Path.GetFileName(s), 2) <> "~$").ToArray
+                If filePath IsNot Nothing AndAlso filePath.Length > 0 Then allDropFiles.AddRange(filePath)
+                sldasmFiles = GetFiles(allFiles(idx), "*.sldasm", chkIncludeSubFolder.Checked)
+                filePath = sldasmFiles.Where(Function(s) Microsoft.VisualBasic.Left(Path.GetFileName(s), 2) <> "~$").ToArray
+                If filePath IsNot Nothing AndAlso filePath.Length > 0 Then allDropFiles.AddRange(filePath)
+                slddrwFiles = GetFiles(allFiles(idx), "*.slddrw", chkIncludeSubFolder.Checked)
+                filePath = slddrwFiles.Where(Function(s) Microsoft.VisualBasic.Left(Path.GetFileName(s), 2) <> "~$").ToArray
+                If filePath IsNot Nothing AndAlso filePath.Length > 0 Then allDropFiles.AddRange(filePath)
+
+                If allDropFiles.Count = 0 Then
+                    MessageBox.Show("対象ファイルが見つかりません", DlgTitle)
+                    btnCreateCSVFile.Enabled = (lstFileVerHistory.Items.Count <> 0)
+                    Continue For
+                End If
+
+                '登録済みファイルの重複除外
+                Dim alFilePath As HashSet(Of String)
+                alFilePath = GetAlFilePath()
+
+                Dim addFiles As List(Of ListViewItem)
+                addFiles = New List(Of ListViewItem)
+
+                For Each inFile In allDropFiles
+                    If alFilePath.Contains(inFile) = False Then
+                        addFiles.Add(AddFileData(inFile))
+                    End If
+                Next
+
+                ' 一括追加を行う
+                If addFiles.Count > 0 Then
+                    lstFileVerHistory.Items.AddRange(addFiles.ToArray)
+                End If
+
+                If lstFileVerHistory.Items.Count <> 0 Then
+                    btnCreateCSVFile.Enabled = True
+                End If
+
             End If
-
-            If lstFileVerHistory.Items.Count <> 0 Then
-                btnCreateCSVFile.Enabled = True
-            End If
-
-        End If
+        Next
 
     End Sub
 

@@ -40,6 +40,13 @@ Public Class FormTests
         Return file
     End Function
 
+    ''' <summary>A link to a file that is gone: it is listed, and reading its history fails.</summary>
+    Private Function Gone() As String
+        Dim link = Path.Combine(root, "gone.sldprt")
+        Process.Start("ln", "-s """ & Path.Combine(root, "nothing") & """ """ & link & """").WaitForExit()
+        Return link
+    End Function
+
     Private Function Click(button As String, Optional answer As String = Nothing) As List(Of String)
         Return Ui.Run(Sub() CType(form.Controls(button), Button).PerformClick(), answer)
     End Function
@@ -108,11 +115,11 @@ Public Class FormTests
 
         Dim empty = Directory.CreateDirectory(Path.Combine(root, "empty")).FullName
         Assert.Equal(Title & "対象ファイルが見つかりません", Assert.Single(Click("btnAddFolder", empty)))
-        Assert.False(form.Controls("btnCreateCSVFile").Enabled)
+        Assert.True(form.Controls("btnCreateCSVFile").Enabled)
     End Sub
 
     <Fact>
-    Public Sub DroppedFilesAndFolderAreListedOnce()
+    Public Sub DroppedFilesAndFoldersAreListedOnce()
         Dim part = Make("a.sldprt")
         Make(Path.Combine("sub", "b.sldasm"))
         Open()
@@ -124,6 +131,16 @@ Public Class FormTests
         SubFolders.Checked = True
         Drop(root)
         Assert.Equal({"a.sldprt", "b.sldasm"}, Names)
+
+        Dim one = Path.GetDirectoryName(Make(Path.Combine("one", "c.slddrw")))
+        Dim two = Path.GetDirectoryName(Make(Path.Combine("two", "d.sldprt")))
+        Drop(Make("e.sldprt"), one, two)
+        Assert.Equal({"a.sldprt", "b.sldasm", "c.slddrw", "d.sldprt", "e.sldprt"}, Names)
+
+        Dim empty = Directory.CreateDirectory(Path.Combine(root, "empty")).FullName
+        Assert.Equal(Title & "対象ファイルが見つかりません", Assert.Single(Ui.Run(Sub() Drop(empty, Make("f.sldprt")))))
+        Assert.Equal("f.sldprt", Names.Last)
+        Assert.True(form.Controls("btnCreateCSVFile").Enabled)
     End Sub
 
     <Fact>
@@ -153,7 +170,7 @@ Public Class FormTests
     Public Sub VersionShownIsTheLastEntrysLabel()
         Open()
         Drop(Make("a.sldprt", "18000[2024/300]" & vbLf & "15000[2022/45,2022/120]"), Make("b.sldprt", "19000[2025/1]"),
-             Make("c.sldprt", "16500[2023/1]"), Make("d.sldprt", "abc[2023/1]"), Make("e.sldprt", ""), Path.Combine(root, "gone.sldprt"))
+             Make("c.sldprt", "16500[2023/1]"), Make("d.sldprt", "abc[2023/1]"), Make("e.sldprt", ""), Gone())
         Assert.Equal({"SOLIDWORKS 2022", "将来のバージョン", "古いバージョン", "不明なバージョン", "", "履歴なし"}, Rows.Select(Function(r) r(2)))
     End Sub
 End Class
