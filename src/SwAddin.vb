@@ -62,6 +62,7 @@ Public Class SwAddin
             addinkey.SetValue(Nothing, 0)
             addinkey.SetValue("Description", SWattr.Description)
             addinkey.SetValue("Title", SWattr.Title)
+            addinkey.Close()
 
             'AddInsStartup 
             rk = Registry.CurrentUser
@@ -70,6 +71,7 @@ Public Class SwAddin
             ' LoadAtStartup is written as a DWORD under CurrentUser, separately from the
             ' LocalMachine entry.
             StartupKey.SetValue(Nothing, SWattr.LoadAtStartup, RegistryValueKind.DWord)
+            StartupKey.Close()
 
         Catch e As NullReferenceException
             System.Console.WriteLine("There was a problem registering this dll: SWattr is null.\n " & e.Message)
@@ -140,6 +142,7 @@ Public Class SwAddin
                 ' returns without a message. When "99" is missing its default is now, the
                 ' difference is under 0.5 s, and the message still shows.
                 If TimeDiff.TotalSeconds >= 0.5 And TimeDiff.TotalSeconds <= 30 Then
+                    rKey.Close()
                     Return False
                 End If
             End If
@@ -155,10 +158,12 @@ Public Class SwAddin
 
             If Not (rKey Is Nothing) Then
                 rKey.SetValue("99", Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss"))
+                rKey.Close()
             Else
                 Dim newKey As RegistryKey
                 newKey = Registry.CurrentUser.CreateSubKey("Software\CKIT\" & PROGRAM_ID)
                 newKey.SetValue("99", Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss"))
+                newKey.Close()
             End If
 
             Return False
