@@ -21,7 +21,7 @@ Public Class CheckFileVersionForm
         DlgTitle = "ファイル保存バージョン確認ツール"
 
     End Sub
-    Private Sub MainForm_Load(sender As System.Object, e As EventArgs) Handles MyBase.Load
+    Private Sub CheckFileVersionForm_Load(sender As System.Object, e As EventArgs) Handles MyBase.Load
 
         'iniファイル指定
         ModuleIni.iniFile = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + "\Setup.ini"
@@ -35,7 +35,7 @@ Public Class CheckFileVersionForm
         chkIncludeSubFolder.Checked = dirFlagBool
 
         '列クリックイベント
-        AddHandler lstFileVerHistory.ColumnClick, New ColumnClickEventHandler(AddressOf listView1_ColumnClick)
+        AddHandler lstFileVerHistory.ColumnClick, New ColumnClickEventHandler(AddressOf lstFileVerHistory_ColumnClick)
         'ListViewのソート
         lstFileVerHistory.ListViewItemSorter = New ListViewColumnSorter()
 
@@ -428,8 +428,8 @@ Public Class CheckFileVersionForm
     Private Sub Form_Close(sender As Object, e As EventArgs) Handles Me.Closed
         '呼び出し終了でini保存
         Dim dirFlagBool As String = chkIncludeSubFolder.Checked
-        ' Boolean-to-String gives "True" or "False", the form MainForm_Load reads back. The
-        ' setting is saved only when the form closes.
+        ' Boolean-to-String gives "True" or "False", the form CheckFileVersionForm_Load reads back.
+        ' The setting is saved only when the form closes.
         WritePrivateProfileString("Pririmex_SWCheckFileVersion", "dirFlag", dirFlagBool, ModuleIni.iniFile)
 
     End Sub
@@ -518,11 +518,11 @@ Public Class CheckFileVersionForm
     End Sub
 
     'ListViewのソート
-    Private Sub listView1_ColumnClick(ByVal sender As Object, ByVal e As ColumnClickEventArgs)
+    Private Sub lstFileVerHistory_ColumnClick(ByVal sender As Object, ByVal e As ColumnClickEventArgs)
 
         Dim lsv As ListViewColumnSorter = TryCast(lstFileVerHistory.ListViewItemSorter, ListViewColumnSorter)
-        ' lsv is Nothing unless MainForm_Load has installed a ListViewColumnSorter, so that setup
-        ' must stay in place.
+        ' lsv is Nothing unless CheckFileVersionForm_Load has installed a ListViewColumnSorter, so
+        ' that setup must stay in place.
         If e.Column = lsv.SortColumn Then
             ' クリックした列が現在の並び替え列である場合、ソート順を逆順にする
             ' （0:ソートなし、1:昇順ソート、2:降順ソート）
