@@ -118,7 +118,6 @@ Public Class SwAddin
         Dim BuildNo As Double
         Dim iMsg As String
 
-        Dim bRet As Boolean
         Dim itemCount As Integer
         Dim i As Integer
         Dim subMenu = Nothing
@@ -199,7 +198,6 @@ Public Class SwAddin
             iSwApp.AddMenuItem3(swDocumentTypes_e.swDocNONE, addinID, "残日数表示@コレクションキットR", -1, "PririmexLkcheck", "", "コレクションキットR", "")
         End If
 
-        bRet = True
         Return True
 
     End Function
