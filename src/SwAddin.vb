@@ -123,7 +123,7 @@ Public Class SwAddin
         Dim subMenu = Nothing
 
         'バージョンダウンを回避するためのロジック
-        Dim dateEndSWVer032010 As Date = "2010/03/01"
+        Dim lastRejectionTime As Date
 
         'メニューを組み込む
         iSwApp.SetAddinCallbackInfo(0, Me, addinID)
@@ -134,8 +134,8 @@ Public Class SwAddin
         If BuildNo < 31 Or BuildNo > 33 Then
             Dim rKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\CKIT\" & PROGRAM_ID, True)
             If Not (rKey Is Nothing) Then
-                dateEndSWVer032010 = CDate(rKey.GetValue("99", Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss"))) '実行日
-                Dim TimeDiff As TimeSpan = CDate(Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss")) - dateEndSWVer032010
+                lastRejectionTime = CDate(rKey.GetValue("99", Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss"))) '実行日
+                Dim TimeDiff As TimeSpan = CDate(Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss")) - lastRejectionTime
 
                 ' "99" holds the last rejection time. A repeat load between 0.5 and 30 s later
                 ' returns without a message. When "99" is missing its default is now, the
