@@ -3,7 +3,7 @@ Imports SolidWorks.Interop.sldworks
 Imports ZenleTix
 
 ''' <summary>
-''' The add-in's jobs, through SwAddin as SOLIDWORKS calls it, with the SldWorks stand-in. Every
+''' What the add-in does, through SwAddin as SOLIDWORKS calls it, with the SldWorks stand-in. Every
 ''' licence check is refused here.
 ''' </summary>
 Public Class AddinTests

@@ -5,7 +5,7 @@ Imports SolidWorks.Interop.sldworks
 Imports ZenleTix
 
 ''' <summary>
-''' The dialog's jobs, through CheckFileVersionForm as the add-in creates it, with the SldWorks
+''' What the dialog does, through CheckFileVersionForm as the add-in creates it, with the SldWorks
 ''' stand-in, on files that each test makes.
 ''' </summary>
 Public Class FormTests
